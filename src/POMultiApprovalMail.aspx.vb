@@ -65,7 +65,7 @@ Partial Class PharmacyStore_POMultiApprovalMail
             If (txtToDate.Value.Trim.Length > 0) Then
                 If _genFn.ConvertToDate(txtToDate.Value.Trim, ToDate, "dd/MM/yyyy") = False Then
                     _genFn.RunScript(Me, "ShowError('Warning','Invalid To Date ');", True)
-                    txtFrmDate.Focus()
+                    txtToDate.Focus()
                     Exit Sub
                 End If
             End If
@@ -216,6 +216,7 @@ Partial Class PharmacyStore_POMultiApprovalMail
                                             Strhead = Strhead & "</tr>"
                                             Strhead = Strhead & "</thead> "
                                             Strhead = Strhead & "<tbody> "
+                                            Dim PoTotal As Decimal = 0
                                             Dim hasRow As Boolean = False
                                             With rptGRNWiseSearch
                                                 For j = 0 To .Items.Count - 1
@@ -243,7 +244,6 @@ Partial Class PharmacyStore_POMultiApprovalMail
                                                             Strhead = Strhead & "</tr>"
                                                             Dim poStoreBLL As New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL
                                                             Dim dtPoDtl As DataTable = New DataTable
-                                                            Dim PoTotal As Decimal = 0
                                                             dtPoDtl = poStoreBLL.GetPurchaseOrderDetailData(poCslno, "E"c, False, "", "PB")
                                                             For k = 0 To dtPoDtl.Rows.Count - 1
                                                                 strDtl = strDtl & "<tr>"
@@ -254,23 +254,23 @@ Partial Class PharmacyStore_POMultiApprovalMail
                                                                 strDtl = strDtl & "</tr>"
                                                                 PoTotal = PoTotal + dtPoDtl.Rows(k)("pdn_value")
                                                             Next
-                                                            PoTotal = FormatNumber(PoTotal, -1)
-                                                            desc = desc.Replace("[GrandTotal]", PoTotal)
-                                                            Dim REGISTER_TYPE As String = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetRegType()
-                                                            If REGISTER_TYPE = "U" Then
-                                                                Dim amt As String() = PoTotal.ToString().Split("."c)
-                                                                If (amt.Length = 2) Then
-                                                                    desc = desc.Replace("[GrandTotalWords]", New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().NumberToWords(amt(0), amt(1), REGISTER_TYPE))
-                                                                Else
-                                                                    desc = desc.Replace("[GrandTotalWords]", New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().NumberToWords(amt(0), "0", REGISTER_TYPE))
-                                                                End If
-                                                            Else
-                                                                desc = desc.Replace("[GrandTotalWords]", NumberToWords(PoTotal))
-                                                            End If
                                                         End If
                                                     End If
                                                 Next
                                             End With
+                                            PoTotal = FormatNumber(PoTotal, -1)
+                                            desc = desc.Replace("[GrandTotal]", PoTotal)
+                                            Dim REGISTER_TYPE As String = New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().GetRegType()
+                                            If REGISTER_TYPE = "U" Then
+                                                Dim amt As String() = PoTotal.ToString().Split("."c)
+                                                If (amt.Length = 2) Then
+                                                    desc = desc.Replace("[GrandTotalWords]", New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().NumberToWords(amt(0), amt(1), REGISTER_TYPE))
+                                                Else
+                                                    desc = desc.Replace("[GrandTotalWords]", New Cylaza.Mediware.CAS.Domain.PharmacyStoreBLL().NumberToWords(amt(0), "0", REGISTER_TYPE))
+                                                End If
+                                            Else
+                                                desc = desc.Replace("[GrandTotalWords]", NumberToWords(PoTotal))
+                                            End If
                                             Strhead = Strhead + "</tbody> "
                                             Strhead = Strhead + "</table>"
                                             Strhead = Strhead + "</div>"
