@@ -35,7 +35,6 @@ Public Class GenFunction
                                      ByVal isBodyHtml As Boolean, ByVal attachment As Stream, ByVal fileName As String) As Boolean
         Try
             Using message As New MailMessage(), client As New SmtpClient()
-                message.From = New MailAddress(CType(ConfigurationManager.GetSection("system.net/mailSettings/smtp"), SmtpSection).From)
                 message.To.Add(mailTo)
                 If cc <> "" Then message.CC.Add(cc)
                 If bcc <> "" Then message.Bcc.Add(bcc)
