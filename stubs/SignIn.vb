@@ -10,7 +10,7 @@ Public Class SignIn
     End Property
 
     Public Sub ProcessRequest(ByVal context As HttpContext) Implements IHttpHandler.ProcessRequest
-        Dim form As NameValueCollection = context.Request.QueryString
+        Dim form = context.Request.QueryString
         If String.IsNullOrEmpty(form("UserCode")) Then
             context.Response.Write("<form>User <input name='UserCode' value='U001'/> Hospital <input name='HoCode' value='H001'/> " &
                                    "Store counter <input name='StoreCounter' value='S001'/> <input type='submit' value='Sign in'/></form>")
