@@ -60,8 +60,7 @@ Public Class PageTests
         Dim unticked As Integer = Data.NewPo(hoCode, first, "A2", -1)
         Dim alsoTicked As Integer = Data.NewPo(hoCode, first, "A3", -1, 2, 5)
         Dim other As Integer = Data.NewPo(hoCode, second, "B1", -1, 3, 100)
-        Dim user As String = Data.NewCode()
-        DataAccess.Execute("INSERT INTO purchase_signature VALUES (@p0, @p1)", user, Png())
+        Dim user As String = Data.NewUser(Png())
         browser.SignIn(user, hoCode)
 
         browser.Send("A1", "A3", "B1")
@@ -87,8 +86,7 @@ Public Class PageTests
         Dim hoCode As String = Data.NewHospital(), noEmail As String = Data.NewSupplier(False), withEmail As String = Data.NewSupplier(True)
         Dim unmailed As Integer = Data.NewPo(hoCode, noEmail, "N1", -1)
         Data.NewPo(hoCode, withEmail, "E1", -1)
-        Dim user As String = Data.NewCode()
-        DataAccess.Execute("INSERT INTO purchase_signature VALUES (@p0, @p1)", user, Text.Encoding.ASCII.GetBytes("not an image"))
+        Dim user As String = Data.NewUser(Text.Encoding.ASCII.GetBytes("not an image"))
         browser.SignIn(user, hoCode)
 
         browser.Send()

@@ -63,6 +63,13 @@ Public Class Data
         Return code
     End Function
 
+    ' A user whose purchase signature holds the bytes given.
+    Public Shared Function NewUser(ByVal signature As Byte()) As String
+        Dim code As String = NewCode()
+        DataAccess.Execute("INSERT INTO purchase_signature VALUES (@p0, @p1)", code, signature)
+        Return code
+    End Function
+
     ' A supplier whose email is its code at supplier.example, or none.
     Public Shared Function NewSupplier(ByVal withEmail As Boolean) As String
         Dim code As String = NewCode()
