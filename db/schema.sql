@@ -39,7 +39,7 @@ CREATE TABLE purchase_order_detail (
     itc_desc text NOT NULL,
     pdn_qty numeric(12, 2) NOT NULL,
     pdn_rate numeric(12, 2) NOT NULL,
-    pdn_value numeric(14, 2) NOT NULL
+    pdn_value numeric(14, 2)
 );
 
 -- The signature image put on the mails that a user sends.

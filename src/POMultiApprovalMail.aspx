@@ -4,16 +4,19 @@
 <head id="Head1" runat="server">
     <title>Approved Purchase Order Mail</title>
     <script type="text/javascript">
+        // Messages shown in one go stay together (a failure after "Mail has been sent !") until OK.
         function ShowError(kind, message) {
-            document.getElementById('divDisplay').innerHTML = '<b>' + kind + '</b> ' + message +
-                ' <input type="button" value="OK" onclick="document.getElementById(\'divBackground\').style.display=\'none\';" />';
+            document.getElementById('divDisplay').innerHTML += '<p><b>' + kind + '</b> ' + message + '</p>';
             document.getElementById('divBackground').style.display = 'block';
         }
     </script>
 </head>
 <body style="font-family:Arial;font-size:10pt;">
     <div id="divBackground" runat="server" style="display:none;position:fixed;top:0;left:0;width:100%;height:100%;background:rgba(0,0,0,0.3);">
-        <div id="divDisplay" runat="server" style="margin:100px auto;width:400px;padding:15px;background:#fff;"></div>
+        <div style="margin:100px auto;width:400px;padding:15px;background:#fff;">
+            <div id="divDisplay" runat="server"></div>
+            <input type="button" value="OK" onclick="document.getElementById('divDisplay').innerHTML='';document.getElementById('divBackground').style.display='none';" />
+        </div>
     </div>
     <form id="form1" runat="server">
         <asp:ScriptManager ID="ScriptManager2" runat="server" />

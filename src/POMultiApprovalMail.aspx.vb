@@ -159,6 +159,7 @@ Partial Class PharmacyStore_POMultiApprovalMail
                                 If hidSuCof.Value.Trim = suCode Then
                                     If Not PoList.Contains(suCode) Then
                                         If Not (supplierAdd.Rows(0).Item("suc_email").ToString()) = "" Then
+                                            hospAddr = ""
                                             If Not IsDBNull(HospitalDt.Rows(0)("HospitalAddress1")) Then
                                                 hospAddr = CStr(HospitalDt.Rows(0)("HospitalAddress1"))
                                             End If
@@ -252,7 +253,7 @@ Partial Class PharmacyStore_POMultiApprovalMail
                                                                 strDtl = strDtl & "</td><td style='text-align:right'>" & If(IsDBNull(dtPoDtl.Rows(k)("pdn_rate")), "", FormatNumber(CDbl(dtPoDtl.Rows(k)("pdn_rate")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>"
                                                                 strDtl = strDtl & "<td style='text-align:right'>" & If(IsDBNull(dtPoDtl.Rows(k)("pdn_value")), "", FormatNumber(CDbl(dtPoDtl.Rows(k)("pdn_value")), 2, TriState.UseDefault, TriState.UseDefault, TriState.False)) & "</td>"
                                                                 strDtl = strDtl & "</tr>"
-                                                                PoTotal = PoTotal + dtPoDtl.Rows(k)("pdn_value")
+                                                                PoTotal = PoTotal + If(IsDBNull(dtPoDtl.Rows(k)("pdn_value")), 0, dtPoDtl.Rows(k)("pdn_value"))
                                                             Next
                                                         End If
                                                     End If
@@ -367,7 +368,8 @@ Partial Class PharmacyStore_POMultiApprovalMail
 
                                             End If
                                         Else
-                                            ComSupEMailMISSED = ComSupEMailMISSED & SuppName
+                                            ComSupEMailMISSED = ComSupEMailMISSED & If(ComSupEMailMISSED = "", "", ", ") & SuppName
+                                            PoList.Add(suCode)
                                             Continue For
                                         End If
                                     End If
@@ -381,7 +383,7 @@ Partial Class PharmacyStore_POMultiApprovalMail
                 Next
             End If
             If ComSupEMailMISSED.Count > 0 Then
-                genFn.RunScript(Me, "ShowError('Error','Please enter email id for " + ComSupEMailMISSED + "! ');", True)
+                genFn.RunScript(Me, "ShowError('Error','Please enter email id for " + HttpUtility.JavaScriptStringEncode(ComSupEMailMISSED) + "! ');", True)
                 FillRepeater()
                 Exit Sub
             End If
@@ -395,6 +397,7 @@ Partial Class PharmacyStore_POMultiApprovalMail
 
         Catch ex As Exception
             genFn.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + System.Web.HttpContext.Current.Request.RawUrl, "", "", ex)
+            Throw
         End Try
     End Sub
 

@@ -60,6 +60,7 @@ Public Class PageTests
         Dim unticked As Integer = Data.NewPo(hoCode, first, "A2", -1)
         Dim alsoTicked As Integer = Data.NewPo(hoCode, first, "A3", -1, 2, 5)
         Dim other As Integer = Data.NewPo(hoCode, second, "B1", -1, 3, 100)
+        DataAccess.Execute("INSERT INTO purchase_order_detail (po_cslno, itc_desc, pdn_qty, pdn_rate) VALUES (@p0, 'Not yet priced', 1, 0)", other)
         Dim user As String = Data.NewUser(Png())
         browser.SignIn(user, hoCode)
 
@@ -81,11 +82,14 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub SendWarnsOfNothingTickedAndOfASupplierWithoutEmail()
+    Public Sub SendWarnsOfNothingTickedOfASupplierWithoutEmailAndOfAFailedMail()
         Dim browser As New Browser()
         Dim hoCode As String = Data.NewHospital(), noEmail As String = Data.NewSupplier(False), withEmail As String = Data.NewSupplier(True)
         Dim unmailed As Integer = Data.NewPo(hoCode, noEmail, "N1", -1)
         Data.NewPo(hoCode, withEmail, "E1", -1)
+        Dim badEmail As String = Data.NewSupplier(False)
+        DataAccess.Execute("UPDATE supplier SET suc_email = 'orders at supplier.example' WHERE su_code = @p0", badEmail)
+        Dim unsent As Integer = Data.NewPo(hoCode, badEmail, "F1", -1)
         Dim user As String = Data.NewUser(Text.Encoding.ASCII.GetBytes("not an image"))
         browser.SignIn(user, hoCode)
 
@@ -98,6 +102,10 @@ Public Class PageTests
 
         browser.Send("E1")
         Assert.DoesNotContain("<img", Assert.Single(Data.MailsTo(withEmail & "@supplier.example")))
+
+        browser.Send("F1")
+        Assert.Contains("ShowError('Error','Mail Sending Failed');", browser.Page)
+        Assert.Equal("N", Data.MailStatus(unsent))
     End Sub
 
     <Fact>
