@@ -401,13 +401,13 @@ Partial Class PharmacyStore_POMultiApprovalMail
         End Try
     End Sub
 
-    Shared Function NumberToWords(ByVal Num As Decimal) As [String]
+    Shared Function NumberToWords(ByVal Num As Decimal) As String
         Dim dtCurr As New DataTable
         Dim retString As String
         Dim sb As New StringBuilder()
         Num = FormatNumber(Num, 2, TriState.False, TriState.UseDefault, TriState.False)
         Dim bDec As Decimal
-        Dim Ruppee As Integer = Convert.ToInt32([Math].Floor(Num))
+        Dim Ruppee As Integer = Convert.ToInt32(Math.Floor(Num))
         Dim n As Integer = Ruppee
         bDec = (Num - Ruppee) * 100
         Dim i, n1, n2, n3 As Integer
@@ -428,16 +428,16 @@ Partial Class PharmacyStore_POMultiApprovalMail
             Return "Zero"
         End If
         'Separating numbers Including Thousand ,Lakh ,Crore
-        Decimals(0) = Convert.ToInt32([Math].Floor(n Mod 1000))
-        Decimals(1) = [Math].Floor(n / 1000)
-        Decimals(2) = [Math].Floor(n / 100000)
-        Decimals(1) = Convert.ToInt32([Math].Floor(Decimals(1) - (100 * Decimals(2))))
-        Decimals(3) = [Math].Floor(n / 10000000)
-        Decimals(2) = Convert.ToInt32([Math].Floor(Decimals(2) - (100 * Decimals(3))))
+        Decimals(0) = Convert.ToInt32(Math.Floor(n Mod 1000))
+        Decimals(1) = Math.Floor(n / 1000)
+        Decimals(2) = Math.Floor(n / 100000)
+        Decimals(1) = Convert.ToInt32(Math.Floor(Decimals(1) - (100 * Decimals(2))))
+        Decimals(3) = Math.Floor(n / 10000000)
+        Decimals(2) = Convert.ToInt32(Math.Floor(Decimals(2) - (100 * Decimals(3))))
 
-        For [next] As Integer = 3 To 0 Step -1
-            If Decimals([next]) <> 0 Then
-                x = [next]
+        For groupNo As Integer = 3 To 0 Step -1
+            If Decimals(groupNo) <> 0 Then
+                x = groupNo
                 Exit For
             End If
         Next
@@ -445,9 +445,9 @@ Partial Class PharmacyStore_POMultiApprovalMail
         For _i As Integer = x To 0 Step -1
             If Decimals(_i) <> 0 Then
                 'Converting numbers below Thousand
-                n3 = Convert.ToInt32([Math].Floor(Decimals(_i) Mod 10))
-                m = [Math].Floor(CDbl(Decimals(_i) / 10))
-                n2 = [Math].Floor(CDbl(Decimals(_i) / 100))
+                n3 = Convert.ToInt32(Math.Floor(Decimals(_i) Mod 10))
+                m = Math.Floor(CDbl(Decimals(_i) / 10))
+                n2 = Math.Floor(CDbl(Decimals(_i) / 100))
                 m = m - 10 * n2
 
                 If (n2 > 0) Then
