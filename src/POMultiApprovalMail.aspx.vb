@@ -113,7 +113,7 @@ Partial Class PharmacyStore_POMultiApprovalMail
         Dim FromDate As DateTime
         Dim FailCount As Integer = 0
         Dim StoreCounter As String
-        Dim EmpCodeStr As String = ""
+        Dim PoCslnoStr As String = ""
         Dim genFn As New GenFunction()
         Dim patientBLL As New Cylaza.Mediware.CAS.Domain.PatientBLL()
         Dim supplierAdd As New DataTable
@@ -154,9 +154,9 @@ Partial Class PharmacyStore_POMultiApprovalMail
                         For i = 0 To .Items.Count - 1
 
                             Dim chkAppr As CheckBox = DirectCast(.Items(i).FindControl("chkAppprove"), CheckBox)
-                            Dim hidSuCof As HtmlControls.HtmlInputHidden = DirectCast(.Items(i).FindControl("hidSuCode"), HtmlControls.HtmlInputHidden)
+                            Dim hidSuCode As HtmlControls.HtmlInputHidden = DirectCast(.Items(i).FindControl("hidSuCode"), HtmlControls.HtmlInputHidden)
                             If (chkAppr.Checked = True) Then
-                                If hidSuCof.Value.Trim = suCode Then
+                                If hidSuCode.Value.Trim = suCode Then
                                     If Not PoList.Contains(suCode) Then
                                         If Not (supplierAdd.Rows(0).Item("suc_email").ToString()) = "" Then
                                             hospAddr = ""
@@ -223,13 +223,13 @@ Partial Class PharmacyStore_POMultiApprovalMail
                                                 For j = 0 To .Items.Count - 1
                                                     Dim chkAppr1 As CheckBox = DirectCast(.Items(j).FindControl("chkAppprove"), CheckBox)
                                                     If (chkAppr1.Checked = True) Then
-                                                        Dim hidSuCofInn As HtmlControls.HtmlInputHidden = DirectCast(.Items(j).FindControl("hidSuCode"), HtmlControls.HtmlInputHidden)
-                                                        If hidSuCofInn.Value.Trim = suCode Then
+                                                        Dim hidSuCodeInner As HtmlControls.HtmlInputHidden = DirectCast(.Items(j).FindControl("hidSuCode"), HtmlControls.HtmlInputHidden)
+                                                        If hidSuCodeInner.Value.Trim = suCode Then
                                                             If hasRow = False Then
                                                                 hasRow = True
                                                             End If
                                                             IsValidEmailId = True
-                                                            EmpCodeStr = EmpCodeStr & DirectCast(.Items(j).FindControl("hidpocslno"), HtmlControls.HtmlInputHidden).Value.Trim() & ","
+                                                            PoCslnoStr = PoCslnoStr & DirectCast(.Items(j).FindControl("hidpocslno"), HtmlControls.HtmlInputHidden).Value.Trim() & ","
                                                             Dim poCslno As String = DirectCast(.Items(j).FindControl("hidpocslno"), HtmlControls.HtmlInputHidden).Value.Trim()
                                                             Strhead = Strhead + "<tr> "
                                                             Strhead = Strhead & "       <td nowrap width='1%' style='text-align:left;height:20px;'>" + DirectCast(.Items(j).FindControl("hidPoNo"), HtmlControls.HtmlInputHidden).Value.Trim() + "</td>"
@@ -341,8 +341,8 @@ Partial Class PharmacyStore_POMultiApprovalMail
                                                     For j = 0 To .Items.Count - 1
                                                         Dim chkAppr1 As CheckBox = DirectCast(.Items(j).FindControl("chkAppprove"), CheckBox)
                                                         If (chkAppr1.Checked = True) Then
-                                                            Dim hidSuCofInn As HtmlControls.HtmlInputHidden = DirectCast(.Items(j).FindControl("hidSuCode"), HtmlControls.HtmlInputHidden)
-                                                            If hidSuCofInn.Value.Trim = suCode Then
+                                                            Dim hidSuCodeInner As HtmlControls.HtmlInputHidden = DirectCast(.Items(j).FindControl("hidSuCode"), HtmlControls.HtmlInputHidden)
+                                                            If hidSuCodeInner.Value.Trim = suCode Then
                                                                 StoreBLL.UpdatePOApprMailStatus(DirectCast(.Items(j).FindControl("hidpocslno"), HtmlControls.HtmlInputHidden).Value.Trim())
                                                             End If
                                                         End If
@@ -358,8 +358,8 @@ Partial Class PharmacyStore_POMultiApprovalMail
                                                     For j = 0 To .Items.Count - 1
                                                         Dim chkAppr1 As CheckBox = DirectCast(.Items(j).FindControl("chkAppprove"), CheckBox)
                                                         If (chkAppr1.Checked = True) Then
-                                                            Dim hidSuCofInn As HtmlControls.HtmlInputHidden = DirectCast(.Items(j).FindControl("hidSuCode"), HtmlControls.HtmlInputHidden)
-                                                            If hidSuCofInn.Value.Trim = suCode Then
+                                                            Dim hidSuCodeInner As HtmlControls.HtmlInputHidden = DirectCast(.Items(j).FindControl("hidSuCode"), HtmlControls.HtmlInputHidden)
+                                                            If hidSuCodeInner.Value.Trim = suCode Then
                                                                 StoreBLL.UpdatePOApprMailStatus(DirectCast(.Items(j).FindControl("hidpocslno"), HtmlControls.HtmlInputHidden).Value.Trim())
                                                             End If
                                                         End If
