@@ -275,8 +275,8 @@ Partial Class PharmacyStore_POMultiApprovalMail
                                             Strhead = Strhead + "</tbody> "
                                             Strhead = Strhead + "</table>"
                                             Strhead = Strhead + "</div>"
-                                            desc = desc.Replace("[POHEAD]", Strhead.ToString())
-                                            desc = desc.Replace("[POList]", strDtl.ToString())
+                                            desc = desc.Replace("[POHEAD]", Strhead)
+                                            desc = desc.Replace("[POList]", strDtl)
                                             desc = desc.Replace("[Dear]", "Dear")
                                             desc = desc.Replace("[Supplier]", supplierAdd.Rows(0).Item("suc_name").ToString())
 
@@ -310,9 +310,7 @@ Partial Class PharmacyStore_POMultiApprovalMail
                                                         If CType(dtSignature.Rows(0)("SIG"), Byte()).Length > 0 Then
                                                             Dim myByte As Byte() = CType(dtSignature.Rows(0)("SIG"), Byte())
                                                             If IsValidImage(myByte) Then
-                                                                Dim myMemoryStream As IO.MemoryStream = New IO.MemoryStream(myByte)
-                                                                Dim img As New HtmlImage()
-                                                                Dim Data As String = "data:image/png;base64," + Convert.ToBase64String(myMemoryStream.ToArray(), 0, myMemoryStream.ToArray().Length)
+                                                                Dim Data As String = "data:image/png;base64," + Convert.ToBase64String(myByte)
                                                                 sbd.Clear()
                                                                 sbd.AppendLine("<img src='" + Data + "' /> <br/>")
                                                             End If
